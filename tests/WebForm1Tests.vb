@@ -58,7 +58,7 @@ Public Class WebForm1Tests
                     Dim line As String, data As Boolean
                     Do
                         line = reader.ReadLine()
-                        session.Append(line & vbLf)
+                        session.Append(If(data And line.StartsWith(".."), line.Substring(1), line) & vbLf)
                         If Not data Or line = "." Then writer.Write(If(line = "DATA", "354 go on", "250 ok") & vbCrLf)
                         data = If(data, line <> ".", line = "DATA")
                     Loop Until line = "QUIT"
