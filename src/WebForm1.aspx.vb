@@ -72,11 +72,11 @@ Public Class WebForm1
             Message.AltMessageBodyEncoding = AddEmailLib.MailEncoding.UUEncode
 
             ' Sender
-            Dim sender2 As AddEmailLib.MailAddressClass
-            sender2 = New AddEmailLib.MailAddressClass()
-            sender2.Address = textSenderEmail.Text
-            sender2.Name = textSenderName.Text
-            Message.Sender = sender2
+            Dim senderAddress As AddEmailLib.MailAddressClass
+            senderAddress = New AddEmailLib.MailAddressClass()
+            senderAddress.Address = textSenderEmail.Text
+            senderAddress.Name = textSenderName.Text
+            Message.Sender = senderAddress
 
             ' Recipient
             If textToEmail.Text.Length > 0 Then
